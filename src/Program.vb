@@ -6,13 +6,9 @@ Module Program
     Sub Main()
         Dim pnpage As PumaPage
 
-        ' This array includes the executable path at index 0, so a length of 1 means no arguments
-        ' were given. My.Application.CommandLineArgs below leaves that path out.
+        ' This array includes the executable path at index 0, so a length of 2 means one argument
+        ' was given. My.Application.CommandLineArgs below leaves that path out.
         Dim cargs() As String = System.Environment.GetCommandLineArgs()
-        If cargs.Length = 1 Then
-            System.Windows.Forms.MessageBox.Show("Use command line parameters, or drag and drop file on this program.")
-            Exit Sub
-        End If
 
         Dim inputImage As String
         Dim outputFile As String
@@ -24,11 +20,9 @@ Module Program
         Dim varValue As String = ""
         Dim tmpArr() As String
 
-        ' A single argument is the dropped file: it is the image, and the output goes beside it
-        ' with an .rtf extension.
+        ' A single argument is the dropped file: it is the image.
         If cargs.Length = 2 Then
             inputImage = cargs(1)
-            outputFile = System.IO.Path.ChangeExtension(cargs(1), ".rtf")
         End If
 
         ' The first pass only reads LoadImage, because the page must be built from its image
@@ -44,6 +38,14 @@ Module Program
                 If varName.ToLower = "LoadImage".ToLower Then inputImage = varValue
             End If
         Next
+
+        ' Without an image, say how to use the program.
+        If inputImage Is Nothing Then
+            System.Windows.Forms.MessageBox.Show("Use command line parameters, or drag and drop file on this program.")
+            Exit Sub
+        End If
+        ' The output goes beside the image as .rtf, unless RecognizeToFileName names it.
+        outputFile = System.IO.Path.ChangeExtension(inputImage, ".rtf")
 
         pnpage = New PumaPage(inputImage)
 

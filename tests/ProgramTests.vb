@@ -42,8 +42,8 @@ Public Class ProgramTests
     Sub OutputSettingsReachTheDocument()
         Assert.Equal(0, Run(load, "-RecognizeToFileName=" & txt, "-FileFormat=txt", "-CodePage=20127", "-UnrecognizedChar=#"))
         Assert.EndsWith("Caf# au lait", IO.File.ReadAllText(txt))
-        Assert.Equal(0, Run(load, "-RecognizeToFileName=" & rtf, "-CodePage=1250", "-CourierName=M", "-SerifName=S", "-SansSerifName=A"))
-        Assert.StartsWith("{\rtf1\ansi\ansicpg1250\deff0{\fonttbl{\f0\froman S;}{\f1\fswiss A;}{\f2\fmodern M;}}", IO.File.ReadAllText(rtf))
+        Assert.Equal(0, Run(load, "-CodePage=1250", "-CourierName=M", "-SerifName=S", "-SansSerifName=A"))
+        Assert.StartsWith("{\rtf1\ansi\ansicpg1250\deff0{\fonttbl{\f0\froman S;}{\f1\fswiss A;}{\f2\fmodern M;}}", IO.File.ReadAllText(folder & "/page.rtf"))
     End Sub
 
     <Fact>
@@ -52,6 +52,14 @@ Public Class ProgramTests
             "-AutoRotateImage=True", "-ScaleImage=2", "-ImproveDotMatrix=True", "-ImproveFax100=True", "-UseTextFormating=True", "-EnableSpeller=True",
             "-RecognizePictures=True", "-RecognizeTables=True", "-DetectBold=True", "-DetectItalic=True", "-DetectSize=True"))
         Assert.StartsWith("The quick brown fox" & vbLf & "jumps", IO.File.ReadAllText(txt))
+    End Sub
+
+    <Fact>
+    Sub WithoutAnImageTheMessageBoxWaits()
+        Using program = Process.Start("mono", """" & bin & "cuneiformclvb.exe"" a b")
+            Assert.False(program.WaitForExit(5000))
+            program.Kill()
+        End Using
     End Sub
 
     <Theory>

@@ -1,8 +1,6 @@
 ' Stand-in for the Puma.Net library, whose OCR engine is Windows-only: the members the program calls,
-' with recognition handed on to Debian's tesseract. ScaleImage, ImproveDotMatrix, ImproveFax100,
-' UseTextFormating, EnableSpeller, RecognizePictures, RecognizeTables and DetectBold, DetectItalic and
-' DetectSize belong to the engine's own image clean-up and font detection, which is not rebuilt: the
-' page keeps them without acting on them.
+' with recognition handed on to Debian's tesseract. The settings of the engine's own image clean-up and
+' font detection (README), which is not rebuilt, are kept without acting on them.
 Public Class PumaPage
     Implements IDisposable
 

@@ -7,14 +7,14 @@ Namespace Utilities
             For Each language In languages
                 If String.Equals(language, name, StringComparison.OrdinalIgnoreCase) Then Return language
             Next
-            Throw New ArgumentException("Unsupported language " & name & ", supported: " & String.Join(", ", languages))
+            Throw New ArgumentException("Unsupported language " & name)
         End Function
     End Class
 
     Public Class FileFormatStrings
         Public Shared Function GetFormat(name As String) As String
             If name.ToLower = "rtf" OrElse name.ToLower = "txt" Then Return name.ToLower
-            Throw New ArgumentException("Unsupported file format " & name & ", supported: rtf, txt")
+            Throw New ArgumentException("Unsupported file format " & name)
         End Function
     End Class
 End Namespace
