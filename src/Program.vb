@@ -4,8 +4,6 @@ Imports Puma.Net.Utilities
 Module Program
     <STAThread>
     Sub Main()
-        Dim pnpage As PumaPage
-
         ' This array includes the executable path at index 0, so a length of 2 means one argument
         ' was given. My.Application.CommandLineArgs below leaves that path out.
         Dim cargs() As String = System.Environment.GetCommandLineArgs()
@@ -47,9 +45,7 @@ Module Program
         ' The output goes beside the image as .rtf, unless RecognizeToFileName names it.
         outputFile = System.IO.Path.ChangeExtension(inputImage, ".rtf")
 
-        pnpage = New PumaPage(inputImage)
-
-        Using pnpage
+        Using pnpage As New PumaPage(inputImage)
             For Each txt As String In My.Application.CommandLineArgs
                 If txt.StartsWith(Key) And txt.Contains(Value) Then
                     tmpArr = txt.Split(Value)
