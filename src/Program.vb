@@ -11,8 +11,8 @@ Module Program
         Dim inputImage As String
         Dim outputFile As String
 
-        Dim Key As String = "-"
-        Dim Value As String = "="
+        Dim prefix As String = "-"
+        Dim separator As String = "="
 
         Dim varName As String = ""
         Dim varValue As String = ""
@@ -26,10 +26,10 @@ Module Program
         ' The first pass only reads LoadImage, because the page must be built from its image
         ' before any other setting can be applied. LoadImage replaces a dropped file.
         For Each txt As String In My.Application.CommandLineArgs
-            If txt.StartsWith(Key) And txt.Contains(Value) Then
+            If txt.StartsWith(prefix) And txt.Contains(separator) Then
                 ' This splits on every "=", and only the first two parts are used, so "-a=b=c"
                 ' gives the value "b".
-                tmpArr = txt.Split(Value)
+                tmpArr = txt.Split(separator)
                 varName = tmpArr(0).Remove(0, 1)
                 varValue = tmpArr(1)
 
@@ -47,8 +47,8 @@ Module Program
 
         Using pnpage As New PumaPage(inputImage)
             For Each txt As String In My.Application.CommandLineArgs
-                If txt.StartsWith(Key) And txt.Contains(Value) Then
-                    tmpArr = txt.Split(Value)
+                If txt.StartsWith(prefix) And txt.Contains(separator) Then
+                    tmpArr = txt.Split(separator)
                     varName = tmpArr(0).Remove(0, 1)
                     varValue = tmpArr(1)
 
